@@ -171,7 +171,7 @@ Public Class CDCFun
                 .Append("   Left Join ( Select ")
                 .Append("       S.ActKeys, S.prjCaseKeys " & vbCrLf)
                 .Append("       , S.PassFlag, S.PassDate, S.PassDTime, S.PassUser, S.attachFilesCode, S.AutoSaveFlag" & vbCrLf)
-                .Append("       , SD.prjYear, SD.prjCaseNo, SD.prjCaseNum, SD.PayName, SD.acmMemo, SD.V2Money" & vbCrLf)
+                .Append("       , SD.prjYear, SD.prjCaseNo, SD.prjCaseNum, SD.PayName, SD.acmMemo, SD.V2Money, SD.NoV2MoneyFlag" & vbCrLf)
                 .Append("       , SD.ContractDate, SD.ContractBDate, SD.ContractEDate, SD.ContractEDateMemo " & vbCrLf)
                 .Append("       , SD.PlanName, SD.AcpPayMoney, SD.VisaMoney, SD.ReserveMoney" & vbCrLf)
                 .Append("       , SD.TotalMoney, SD.gov_y, SD.gov_n, SD.auth_a, SD.auth_s, SD.auth_o, SD.report_y" & vbCrLf)

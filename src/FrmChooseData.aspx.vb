@@ -16,7 +16,8 @@ Public Class FrmChooseData
         ' 0 gets queried.
         intDefPrjYear = Session("Default_Year")
 
-        Dim dtMain As DataTable = DB.CDCFun5.DAT.DAL.ficSubsidyData.GetSelectDT(intDefPrjYear, 0)
+        Dim dtMain As DataTable = DB.BeltaLor.DAT.DAL.ficSubsidyData.GetSelectDT(intDefPrjYear, 0)
+        GridView1.DataSource = dtMain : GridView1.DataBind()
 
     End Sub
 

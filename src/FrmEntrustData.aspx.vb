@@ -33,7 +33,7 @@ Partial Public Class FrmEntrustData
         intDefPrjYear = Session("Default_Year")
         strDefWorkDepCode = Session("Default_WorkUnitNo")
 
-        objNVCParams = DB.DALRIVIKFun.DAT.BaseFun.CollectPageUrlParams()
+        objNVCParams = CDCFun.GetPageParams()
         If Not IsPostBack = True Then
             Table2.Visible = False
             BtnDelete.Attributes.Add("onclick", "if(confirm('是否確定刪除本筆資料的設定?')) return confirm('確定要永久刪除本筆資料的設定?'); else return false;")
@@ -58,7 +58,7 @@ Partial Public Class FrmEntrustData
 
         Dim intPrjCaseNo As Integer = Val(GetCtrlVal("TBPrjCaseNo"))
         If intPrjCaseNo > 0 Then
-            Dim intRelCaseNoCount As Integer = DALRIVIKFun.GetActPrjDataInRelTable("RelActEntrustDtl", intDefPrjYear & ":" & intPrjCaseNo)
+            Dim intRelCaseNoCount As Integer = CDCFun.GetActPrjDataInRelTable("RelActEntrustDtl", intDefPrjYear & ":" & intPrjCaseNo)
             If intRelCaseNoCount > 1 Then LBGrpSetMsg.Text = "本筆資料設定內容有其他核銷資料套用，如果修改本資料，其他資料內容也會同時異動。<BR>如果要修改且不影響其他設定內容，請先刪除後再進行修改。"
             If BtnSave.Enabled = False Then
                 btnSetAcmWordNum.Enabled = True
@@ -729,13 +729,13 @@ Partial Public Class FrmEntrustData
     End Sub
 
     Protected Sub btnSetAcmWordNum_Click(sender As Object, e As EventArgs) Handles btnSetAcmWordNum.Click
-        Dim dt As DataTable = DALRIVIKFun.GetActDataByAcmWordNum(intDefPrjYear,
+        Dim dt As DataTable = CDCFun.GetActDataByAcmWordNum(intDefPrjYear,
                                                             objNVCParams("acmWordNum"), "6", "0251", Nothing)
         BatchUpateData(dt)
     End Sub
 
     Protected Sub btnSetAcmWordNumPayName_Click(sender As Object, e As EventArgs) Handles btnSetAcmWordNumPayName.Click
-        Dim dt As DataTable = DALRIVIKFun.GetActDataByAcmWordNum(intDefPrjYear,
+        Dim dt As DataTable = CDCFun.GetActDataByAcmWordNum(intDefPrjYear,
                                                             objNVCParams("acmWordNum"), "6", "0251", TBPayName.Text)
         BatchUpateData(dt)
     End Sub

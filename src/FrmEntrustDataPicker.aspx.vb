@@ -31,7 +31,8 @@ Public Class FrmEntrustDataPicker
         Dim strFilter As String = Nothing
         Dim strSort As String = Nothing
 
-        Dim dtSub As DataTable = DB.CDCFun5.DAT.DAL.ficSubsidyData.GetSelectDT(intPrjYear, intFncItm, strKeyA, strKeyB, strKeyC)
+        Dim dtSub As DataTable = DB.BeltaLor.DAT.DAL.ficSubsidyData.GetSelectDT(intPrjYear, intFncItm, strKeyA, strKeyB, strKeyC)
+        GridView1.DataSource = dtSub : GridView1.DataBind()
 
     End Sub
 

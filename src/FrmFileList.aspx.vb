@@ -8,7 +8,9 @@ Public Class FrmFileList
     End Sub
 
     Protected Sub BtnPrint_Click(sender As Object, e As EventArgs) Handles BtnPrint.Click
-
+        Dim wsParams As New MyDBTools.DBBaseTool.ParameterCollection
+        wsParams.Add(MyDBTools.DBSQLTool.GetSqlParameter("@parAcmYear", Session("Default_Year") & ":%", SqlDbType.VarChar))
+        GridView1.DataSource = MyDBTools.DBSQLTool.GetDBTable(GetDataSql(), wsParams) : GridView1.DataBind()
     End Sub
 
     Private Function GetDataSql() As String
@@ -35,7 +37,7 @@ Public Class FrmFileList
             .Append("   ) DS " & vbCrLf)
             .Append("   Order By acmWordNum, fidDNo" & vbCrLf)
         End With
-
+        Return sb.ToString
 
     End Function
 

@@ -29,7 +29,7 @@ Public Class FrmMemoData
         intDefYear = CInt(Session("Default_Year"))
         strDefUserName = Session("Default_UserName")
 
-        objNVCParams = DALRIVIKFun.GetPageParams()
+        objNVCParams = CDCFun.GetPageParams()
         strDefRptFlag = Right("0" & objNVCParams("rptflag") & "", 2)
         strDefTableName = (objNVCParams("TableName") & "")
 

@@ -72,9 +72,9 @@ Partial Public Class FrmMemoPicker
 
             Dim dt As DataTable
             If strDefRptFlag = "7" OrElse strDefRptFlag = "07" Then
-                dt = DB.CDCFun5.DAT.DAL.ficSubsidyMemo.GetSelectDT(intDefYear, 0, Nothing, strWhere, Nothing, pars)
+                dt = DB.BeltaLor.DAT.DAL.ficSubsidyMemo.GetSelectDT(intDefYear, 0, Nothing, strWhere, Nothing, pars)
             Else
-                dt = DB.CDCFun5.DAT.DAL.ficEntrustMemo.GetSelectDT(intDefYear, 0, Nothing, strWhere, Nothing, pars)
+                dt = DB.BeltaLor.DAT.DAL.ficEntrustMemo.GetSelectDT(intDefYear, 0, Nothing, strWhere, Nothing, pars)
             End If
             ViewState("objSelectDT") = dt
             With GridView2
@@ -108,9 +108,9 @@ Partial Public Class FrmMemoPicker
             If strSelected <> Nothing Then sqlWhere &= " And Not LTrim(memoYear) + ':' + LTrim(memoNo) In (" & strSelected & ")"
 
             If strDefRptFlag = "7" OrElse strDefRptFlag = "07" Then
-                dt = DB.CDCFun5.DAT.DAL.ficSubsidyMemo.GetSelectDT(intDefYear, 0, Nothing, sqlWhere, Nothing, pars)
+                dt = DB.BeltaLor.DAT.DAL.ficSubsidyMemo.GetSelectDT(intDefYear, 0, Nothing, sqlWhere, Nothing, pars)
             Else
-                dt = DB.CDCFun5.DAT.DAL.ficEntrustMemo.GetSelectDT(intDefYear, 0, Nothing, sqlWhere, Nothing, pars)
+                dt = DB.BeltaLor.DAT.DAL.ficEntrustMemo.GetSelectDT(intDefYear, 0, Nothing, sqlWhere, Nothing, pars)
             End If
 
             ViewState("objUnSelectDT") = dt
@@ -179,17 +179,17 @@ Partial Public Class FrmMemoPicker
 
         If strDefRptFlag = "7" OrElse strDefRptFlag = "07" Then
             If dtUnSelected Is Nothing Then
-                dtUnSelected = DB.CDCFun5.DAT.DAL.ficSubsidyMemo.GetEmptyDTByStringType
+                dtUnSelected = DB.BeltaLor.DAT.DAL.ficSubsidyMemo.GetEmptyDTByStringType
             End If
             If dtSelected Is Nothing Then
-                dtSelected = DB.CDCFun5.DAT.DAL.ficSubsidyMemo.GetEmptyDTByStringType
+                dtSelected = DB.BeltaLor.DAT.DAL.ficSubsidyMemo.GetEmptyDTByStringType
             End If
         Else
             If dtUnSelected Is Nothing Then
-                dtUnSelected = DB.CDCFun5.DAT.DAL.ficEntrustMemo.GetEmptyDTByStringType
+                dtUnSelected = DB.BeltaLor.DAT.DAL.ficEntrustMemo.GetEmptyDTByStringType
             End If
             If dtSelected Is Nothing Then
-                dtSelected = DB.CDCFun5.DAT.DAL.ficEntrustMemo.GetEmptyDTByStringType
+                dtSelected = DB.BeltaLor.DAT.DAL.ficEntrustMemo.GetEmptyDTByStringType
             End If
         End If
 
@@ -218,17 +218,17 @@ Partial Public Class FrmMemoPicker
 
         If strDefRptFlag = "7" OrElse strDefRptFlag = "07" Then
             If dtUnSelected Is Nothing Then
-                dtUnSelected = DB.CDCFun5.DAT.DAL.ficSubsidyMemo.GetEmptyDTByStringType
+                dtUnSelected = DB.BeltaLor.DAT.DAL.ficSubsidyMemo.GetEmptyDTByStringType
             End If
             If dtSelected Is Nothing Then
-                dtSelected = DB.CDCFun5.DAT.DAL.ficSubsidyMemo.GetEmptyDTByStringType
+                dtSelected = DB.BeltaLor.DAT.DAL.ficSubsidyMemo.GetEmptyDTByStringType
             End If
         Else
             If dtUnSelected Is Nothing Then
-                dtUnSelected = DB.CDCFun5.DAT.DAL.ficEntrustMemo.GetEmptyDTByStringType
+                dtUnSelected = DB.BeltaLor.DAT.DAL.ficEntrustMemo.GetEmptyDTByStringType
             End If
             If dtSelected Is Nothing Then
-                dtSelected = DB.CDCFun5.DAT.DAL.ficEntrustMemo.GetEmptyDTByStringType
+                dtSelected = DB.BeltaLor.DAT.DAL.ficEntrustMemo.GetEmptyDTByStringType
             End If
         End If
 
@@ -276,17 +276,17 @@ Partial Public Class FrmMemoPicker
 
         If strDefRptFlag = "7" OrElse strDefRptFlag = "07" Then
             If dtUnSelected Is Nothing Then
-                dtUnSelected = DB.CDCFun5.DAT.DAL.ficSubsidyMemo.GetEmptyDTByStringType
+                dtUnSelected = DB.BeltaLor.DAT.DAL.ficSubsidyMemo.GetEmptyDTByStringType
             End If
             If dtSelected Is Nothing Then
-                dtSelected = DB.CDCFun5.DAT.DAL.ficSubsidyMemo.GetEmptyDTByStringType
+                dtSelected = DB.BeltaLor.DAT.DAL.ficSubsidyMemo.GetEmptyDTByStringType
             End If
         Else
             If dtUnSelected Is Nothing Then
-                dtUnSelected = DB.CDCFun5.DAT.DAL.ficEntrustMemo.GetEmptyDTByStringType
+                dtUnSelected = DB.BeltaLor.DAT.DAL.ficEntrustMemo.GetEmptyDTByStringType
             End If
             If dtSelected Is Nothing Then
-                dtSelected = DB.CDCFun5.DAT.DAL.ficEntrustMemo.GetEmptyDTByStringType
+                dtSelected = DB.BeltaLor.DAT.DAL.ficEntrustMemo.GetEmptyDTByStringType
             End If
         End If
 
@@ -317,17 +317,17 @@ Partial Public Class FrmMemoPicker
 
         If strDefRptFlag = "7" OrElse strDefRptFlag = "07" Then
             If dtUnSelected Is Nothing Then
-                dtUnSelected = DB.CDCFun5.DAT.DAL.ficSubsidyMemo.GetEmptyDTByStringType
+                dtUnSelected = DB.BeltaLor.DAT.DAL.ficSubsidyMemo.GetEmptyDTByStringType
             End If
             If dtSelected Is Nothing Then
-                dtSelected = DB.CDCFun5.DAT.DAL.ficSubsidyMemo.GetEmptyDTByStringType
+                dtSelected = DB.BeltaLor.DAT.DAL.ficSubsidyMemo.GetEmptyDTByStringType
             End If
         Else
             If dtUnSelected Is Nothing Then
-                dtUnSelected = DB.CDCFun5.DAT.DAL.ficEntrustMemo.GetEmptyDTByStringType
+                dtUnSelected = DB.BeltaLor.DAT.DAL.ficEntrustMemo.GetEmptyDTByStringType
             End If
             If dtSelected Is Nothing Then
-                dtSelected = DB.CDCFun5.DAT.DAL.ficEntrustMemo.GetEmptyDTByStringType
+                dtSelected = DB.BeltaLor.DAT.DAL.ficEntrustMemo.GetEmptyDTByStringType
             End If
         End If
 

@@ -21,7 +21,7 @@ Partial Class FrmSubsidyData
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         strDefLoginUserName = Session("Login_UserName")
         intDefPrjYear = Session("Default_Year") '計畫年度
-        objNVCParams = DB.DALRIVIKFun.DAT.BaseFun.CollectPageUrlParams() '收集傳入參數到 NameValueCollection
+        objNVCParams = CDCFun.GetPageParams() '收集傳入參數到 NameValueCollection
         '第一次載入才做
         If Not IsPostBack Then
             Table2.Visible = False
@@ -47,7 +47,7 @@ Partial Class FrmSubsidyData
         End If
         Dim intPrjCaseNo As Integer = Val(MyWebTools.ObjCtrlTool.GetCtrlVal("TBPrjCaseNo"))
         If intPrjCaseNo > 0 Then
-            Dim intGrpSetRowCnt = DALRIVIKFun.GetActPrjDataInRelTable("RelActSubSidyDtl", intDefPrjYear & ":" & intPrjCaseNo)
+            Dim intGrpSetRowCnt = CDCFun.GetActPrjDataInRelTable("RelActSubSidyDtl", intDefPrjYear & ":" & intPrjCaseNo)
             If intGrpSetRowCnt > 1 Then
                 LBGrpSetMsg.Text = "本筆資料設定內容有其他核銷資料套用，如果修改本資料，其他資料內容也會同時異動。<BR>如果要修改且不影響其他設定內容，請先刪除後再進行修改。"
             End If
@@ -658,12 +658,12 @@ Partial Class FrmSubsidyData
 
 #Region "多筆套用設定"
     Protected Sub btnSetAcmWordNum_Click(sender As Object, e As EventArgs) Handles btnSetAcmWordNum.Click
-        Dim objActDataDT As DataTable = DALRIVIKFun.GetActDataByAcmWordNum(intDefPrjYear, objNVCParams("acmWordNum"), "7", "04")
+        Dim objActDataDT As DataTable = CDCFun.GetActDataByAcmWordNum(intDefPrjYear, objNVCParams("acmWordNum"), "7", "04")
         BatchUpateData(objActDataDT)
     End Sub
 
     Protected Sub btnSetAcmWordNumPayName_Click(sender As Object, e As EventArgs) Handles btnSetAcmWordNumPayName.Click
-        Dim objActDataDT As DataTable = DALRIVIKFun.GetActDataByAcmWordNum(intDefPrjYear, objNVCParams("acmWordNum"), "7", "04", TBOulName.Text)
+        Dim objActDataDT As DataTable = CDCFun.GetActDataByAcmWordNum(intDefPrjYear, objNVCParams("acmWordNum"), "7", "04", TBOulName.Text)
         BatchUpateData(objActDataDT)
     End Sub
 
