@@ -20,7 +20,7 @@ Public Class FrmFileList
         With sb
             .Append("")
             .Append("  Select " & vbCrLf)
-            .Append("  acmWordNum,FD.fimPK, FD.fidDNo, FD.fidName, FD.fidExtension " & vbCrLf)
+            .Append("  acmWordNum,DS.fimPK, DS.fidDNo, DS.fidName, DS.fidExtension " & vbCrLf)
             .Append("  From " & vbCrLf)
             .Append("  (" & vbCrLf)
             .Append("   Select " & vbCrLf)

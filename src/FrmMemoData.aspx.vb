@@ -419,6 +419,7 @@ Public Class FrmMemoData
         Next
 
         TBOrderTxt.Value = parOrderTxt
+        BindGrid1Data()
     End Sub
 
     Private Sub GetCurrentIndex()
