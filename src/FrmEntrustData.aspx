@@ -184,7 +184,7 @@
                                     <a href="#" onclick="fnAddMemoKey('<%# Eval("memoYear") %>:<%# Eval("memoNo") %>'); return false;">套用</a>
                                 </ItemTemplate>
                             </asp:TemplateField>
-                            <asp:BoundField DataField="memoAliasNo" HeaderText="註" />
+                            <asp:BoundField DataField="memoAliasNo" HeaderText="註" DataFormatString="註{0}" />
                             <asp:BoundField DataField="memo" HeaderText="註記內容" />
                         </Columns>
                     </asp:GridView>
