@@ -61,10 +61,6 @@
                         function fnCopyMemo() {
                             document.getElementById('<%= TBmemo1.ClientID %>').value = document.getElementById('<%= TBacmMemo.ClientID %>').value;
                         }
-                        function fnSetToday(id) {
-                            var d = new Date();
-                            document.getElementById(id).value = (d.getFullYear() - 1911) + '/' + ('0' + (d.getMonth() + 1)).slice(-2) + '/' + ('0' + d.getDate()).slice(-2);
-                        }
                     </script>
                 </td>
             </tr>
@@ -97,7 +93,7 @@
                 <td>訂約日期</td>
                 <td>
                     <asp:TextBox ID="TBContractDate" runat="server"></asp:TextBox>
-                    <input type="button" id="Button2" runat="server" value="今天" onclick="fnSetToday('TBContractDate');" />
+                    <input type="button" id="Button2" runat="server" value="日曆" />
                     <asp:CheckBox ID="CBNoContractDateFlag" runat="server" Text="無訂約日期" />
                 </td>
             </tr>
@@ -105,7 +101,7 @@
                 <td>完成預定日期</td>
                 <td>
                     <asp:TextBox ID="TBContractBDate" runat="server"></asp:TextBox>
-                    <input type="button" id="Button1" runat="server" value="今天" onclick="fnSetToday('TBContractBDate');" />
+                    <input type="button" id="Button1" runat="server" value="日曆" />
                     <asp:CheckBox ID="CBNoContractBDateFlag" runat="server" Text="無預定日期" />
                 </td>
             </tr>
@@ -113,7 +109,7 @@
                 <td>完成實際日期</td>
                 <td>
                     <asp:TextBox ID="TBContractEDate" runat="server"></asp:TextBox>
-                    <input type="button" id="Button3" runat="server" value="今天" onclick="fnSetToday('TBContractEDate');" />
+                    <input type="button" id="Button3" runat="server" value="日曆" />
                     <asp:CheckBox ID="CBNoContractEDateFlag" runat="server" Text="無實際日期" />
                 </td>
             </tr>
