@@ -11,7 +11,7 @@ export DEBIAN_FRONTEND=noninteractive DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOG
 mkdir -p "$RUN/nginx-tmp"
 
 # 1. packages
-PKGS="mono-runtime mono-mcs libmono-system-web4.0-cil libmono-system-data4.0-cil libmono-system-net-http4.0-cil libmono-i18n4.0-all mono-fastcgi-server4 nginx postgresql curl"
+PKGS="mono-runtime mono-mcs libmono-system-web4.0-cil libmono-system-data4.0-cil libmono-i18n4.0-all mono-fastcgi-server4 nginx postgresql curl"
 MISSING=""
 for p in $PKGS; do
     dpkg-query -W -f='${Status}' "$p" 2>/dev/null | grep -q "ok installed" || MISSING="$MISSING $p"
