@@ -90,9 +90,6 @@ Module Program
                 .AppendLine("CREATE OR REPLACE FUNCTION ts_isnull(" & strType & ", text) RETURNS " & strType & " LANGUAGE sql IMMUTABLE AS $$ SELECT coalesce($1, " & strConv & ") $$;")
             Next
             .AppendLine("CREATE OR REPLACE FUNCTION ltrim(numeric) RETURNS text LANGUAGE sql IMMUTABLE AS $$ SELECT $1::text $$;")
-            .AppendLine("CREATE OR REPLACE FUNCTION rtrim(numeric) RETURNS text LANGUAGE sql IMMUTABLE AS $$ SELECT $1::text $$;")
-            .AppendLine("CREATE OR REPLACE FUNCTION len(text) RETURNS integer LANGUAGE sql IMMUTABLE AS $$ SELECT length(rtrim($1)) $$;")
-            .AppendLine("CREATE OR REPLACE FUNCTION getdate() RETURNS timestamp LANGUAGE sql AS $$ SELECT localtimestamp(3) $$;")
             .AppendLine("CREATE OR REPLACE FUNCTION ts_add(text, text) RETURNS text LANGUAGE sql IMMUTABLE AS $$ SELECT $1 || $2 $$;")
             .AppendLine("CREATE OR REPLACE FUNCTION ts_eq(numeric, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS $$ SELECT $1 = ts_num($2) $$;")
             .AppendLine("CREATE OR REPLACE FUNCTION ts_ne(numeric, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS $$ SELECT $1 <> ts_num($2) $$;")
