@@ -105,22 +105,16 @@ Namespace Sys.FileUploadManager
             ' Moves the key's uploaded files from fileDetailTemp to fileDetail in the caller's transaction.
             Public Sub Save(ByVal parData As FileUploadManagerData, ByVal parTrans As SqlTransaction)
                 If Key = "" Then Return
-                Dim objCn As SqlConnection = Nothing
-                If parTrans IsNot Nothing Then objCn = parTrans.Connection Else objCn = MyDBTools.DBSQLTool.NewCn()
-                Try
-                    Dim objParams As New MyDBTools.DBBaseTool.ParameterCollection
-                    With objParams
-                        .Add(MyDBTools.DBSQLTool.GetSqlParameter("@parKey", Key, SqlDbType.VarChar))
-                        .Add(MyDBTools.DBSQLTool.GetSqlParameter("@parUserName", parData.CreateUserName, SqlDbType.NVarChar))
-                        .Add(MyDBTools.DBSQLTool.GetSqlParameter("@parUserNo", parData.CreateUserNo, SqlDbType.Int))
-                    End With
-                    MyDBTools.DBSQLTool.ExecSql("Insert Into fileDetail (fimPK, fidDNo, fidName, fidExtension, fidSize, fidPath, CreateUserName, CreateUserNo, CreateDTime)" &
-                                                " Select fimPK, fidDNo, fidName, fidExtension, fidSize, fidPath, @parUserName, @parUserNo, CreateDTime From fileDetailTemp Where fimPK=@parKey", objParams, objCn, parTrans)
-                    objParams.RemoveRange(1, 2)
-                    MyDBTools.DBSQLTool.ExecSql("Delete From fileDetailTemp Where fimPK=@parKey", objParams, objCn, parTrans)
-                Finally
-                    If parTrans Is Nothing Then MyDBTools.DBSQLTool.CloseCn(objCn)
-                End Try
+                Dim objParams As New MyDBTools.DBBaseTool.ParameterCollection
+                With objParams
+                    .Add(MyDBTools.DBSQLTool.GetSqlParameter("@parKey", Key, SqlDbType.VarChar))
+                    .Add(MyDBTools.DBSQLTool.GetSqlParameter("@parUserName", parData.CreateUserName, SqlDbType.NVarChar))
+                    .Add(MyDBTools.DBSQLTool.GetSqlParameter("@parUserNo", parData.CreateUserNo, SqlDbType.Int))
+                End With
+                MyDBTools.DBSQLTool.ExecSql("Insert Into fileDetail (fimPK, fidDNo, fidName, fidExtension, fidSize, fidPath, CreateUserName, CreateUserNo, CreateDTime)" &
+                                            " Select fimPK, fidDNo, fidName, fidExtension, fidSize, fidPath, @parUserName, @parUserNo, CreateDTime From fileDetailTemp Where fimPK=@parKey", objParams, parTrans.Connection, parTrans)
+                objParams.RemoveRange(1, 2)
+                MyDBTools.DBSQLTool.ExecSql("Delete From fileDetailTemp Where fimPK=@parKey", objParams, parTrans.Connection, parTrans)
             End Sub
 
             Protected Overrides Sub RenderContents(ByVal writer As HtmlTextWriter)

@@ -28,7 +28,6 @@ Namespace MyAutoUpdateDBData
                 objCm = Nothing
             End If
             Try
-                CheckName(parTableName)
                 ' Only the columns the table has are written (a joined DataTable may carry more).
                 Dim dtTableCols As DataTable = MyDBTools.DBSQLTool.GetDBTable("Select * From " & parTableName & " Where 1=0", Nothing, Nothing, objCn, objTrans)
                 Dim lstTableCols As New List(Of String)
@@ -65,18 +64,11 @@ Namespace MyAutoUpdateDBData
 
         ' One statement (text and its @p0.. parameters) per row that is not deleted; parTableCols: the table's columns (Nothing: all of parDT's).
         Friend Shared Function BuildCommands(ByVal parTableName As String, ByVal parKeyCols As String(), ByVal parDT As DataTable, ByVal parType As EnumClass.SqlDMLType, ByVal parTableCols As List(Of String)) As List(Of KeyValuePair(Of String, List(Of SqlParameter)))
-            CheckName(parTableName)
-            If parKeyCols Is Nothing Then parKeyCols = New String() {}
-            For Each strKey As String In parKeyCols
-                CheckName(strKey)
-            Next
             Dim lstCols As New List(Of DataColumn)
             For Each objCol As DataColumn In parDT.Columns
                 If parTableCols IsNot Nothing AndAlso Not parTableCols.Contains(objCol.ColumnName, StringComparer.OrdinalIgnoreCase) Then Continue For
-                CheckName(objCol.ColumnName)
                 lstCols.Add(objCol)
             Next
-            If parType <> EnumClass.SqlDMLType.Insert AndAlso parKeyCols.Length = 0 Then Throw New ArgumentException("No key columns for " & parTableName)
 
             Dim lstCmds As New List(Of KeyValuePair(Of String, List(Of SqlParameter)))
             For Each objRow As DataRow In parDT.Rows
@@ -137,10 +129,6 @@ Namespace MyAutoUpdateDBData
             parPars.Add(objPar)
             Return strName
         End Function
-
-        Private Shared Sub CheckName(ByVal parName As String)
-            If Not Regex.IsMatch(parName & "", "^[\w]+$") Then Throw New ArgumentException("Bad table or column name: " & parName)
-        End Sub
 
     End Class
 
