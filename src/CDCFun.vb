@@ -377,7 +377,7 @@ Public Class CDCFun
             .Append("       Left join actPay P On P.acmYear=PV.acmYear And P.acmNo=IsNull(PV.acmNoPrv, PV.acmNo) " & vbCrLf)
             .Append("       		And P.acpPayYear=PV.acpPayYear And P.acpPayNo= PV.acpPayNo" & vbCrLf)
             .Append("       Left Join actPayVisa1 PV1 On PV1.acmYear=PV.acmYear AND PV1.acmNo=PV.acmNo AND PV1.acvNo=PV.acvNo" & vbCrLf)
-            .Append("               AND PV1.acmNo1=PV.acmNo1 AND PV1.acvNo1=PV.acvNo1 AND PV1.acmNo2=PV.acmNo2 AND PV1.acvNo2=PV1.acvNo2" & vbCrLf)
+            .Append("               AND PV1.acmNo1=PV.acmNo1 AND PV1.acvNo1=PV.acvNo1 AND PV1.acmNo2=PV.acmNo2 AND PV1.acvNo2=PV.acvNo2" & vbCrLf)
             .Append("               AND PV1.acpPayYear=PV.acpPayYear AND PV1.acpPayNo=PV.acpPayNo AND PV1.acvSubNo=PV.acvSubNo" & vbCrLf)
             .Append("       Where 1=1 " & vbCrLf)
             If parOulCode <> Nothing Then

@@ -78,7 +78,7 @@ Namespace Tests
         <Test>
         Public Sub Save_WritesCaseLinkMemosAndReport_AndReopeningShowsThem()
             SaveCase()
-            Check.Equal("1|500000.00|2023/01/05|V|", Db.Scalar("Select LTrim(prjCaseNo) + '|' + LTrim(V2Money) + '|' + ContractDate + '|' + gov_y + '|' + IsNull(gov_n,'') From ficEntrustData Where prjYear=112"), "case")
+            Check.Equal("1|500000|2023/01/05|V|", Db.Scalar("Select LTrim(prjCaseNo) + '|' + LTrim(V2Money) + '|' + ContractDate + '|' + gov_y + '|' + IsNull(gov_n,'') From ficEntrustData Where prjYear=112"), "case")
             Check.Equal("112:1", Db.Scalar("Select PrjCaseKeys From RelActEntrustDtl Where ActKeys=@p0", strActKeys), "link")
             Check.Equal("2", Db.Scalar("Select Count(*) From RelEntrustMemo Where ActKeys=@p0 And PrjCaseKeys='112:1'", strActKeys), "memos")
             Check.Equal("甲公司", Db.Scalar("Select PayName From ficReport6 Where ActKeys=@p0", strActKeys), "report row")

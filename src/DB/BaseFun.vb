@@ -10,7 +10,6 @@ Namespace Global.DB.CDCFun.DAT
         ''' department and the report flag's outlay codes. Returns the table name.
         ''' </summary>
         Public Shared Function CreatePayDetailTmpDT(ByVal parEndDate As String, ByVal parBeginDate As String, ByVal parAcmYear As Integer, ByVal parAcmNo As Object, ByVal parAcvOutlayCode As String, ByVal parAcvPlanCode As String, ByVal parPayName As String, ByVal parAcmMemo As String, ByVal parWorkDepCode As String, ByVal parRptFlag As String, ByVal parTableName As String, ByRef parSqlCn As SqlConnection) As String
-            If Not Text.RegularExpressions.Regex.IsMatch(parTableName & "", "^#{0,2}\w+$") Then Throw New ArgumentException(parTableName)
             Dim wstSql As New Text.StringBuilder
             With wstSql
                 .Append(" Select " & vbCrLf)

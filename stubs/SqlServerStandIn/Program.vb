@@ -76,7 +76,7 @@ Module Program
         End Using
     End Sub
 
-    ' T-SQL built-ins and implicit conversions the site leans on: IsNull (also number/date with ''),
+    ' T-SQL built-ins and implicit conversions the site leans on: IsNull (also integer, float or date with ''),
     ' LTrim of a number, string +, number or date compared with text, Len, GetDate.
     Sub CreateHelpers(parCn As NpgsqlConnection)
         Dim objSql As New StringBuilder
@@ -85,7 +85,7 @@ Module Program
             .AppendLine("CREATE OR REPLACE FUNCTION ts_date(text) RETURNS timestamp LANGUAGE sql IMMUTABLE AS $$ SELECT CASE WHEN btrim($1)='' THEN timestamp '1900-01-01' ELSE btrim($1)::timestamp END $$;")
             .AppendLine("CREATE OR REPLACE FUNCTION ts_isnull(text, text) RETURNS text LANGUAGE sql IMMUTABLE AS $$ SELECT coalesce($1, $2) $$;")
             For Each strType In New String() {"smallint", "integer", "bigint", "numeric", "double precision", "timestamp"}
-                Dim strConv As String = If(strType = "timestamp", "ts_date($2)", "ts_num($2)::" & strType)
+                Dim strConv As String = If(strType = "timestamp", "ts_date($2)", If(strType = "numeric", "$2::numeric", "ts_num($2)::" & strType))
                 .AppendLine("CREATE OR REPLACE FUNCTION ts_isnull(" & strType & ", " & strType & ") RETURNS " & strType & " LANGUAGE sql IMMUTABLE AS $$ SELECT coalesce($1, $2) $$;")
                 .AppendLine("CREATE OR REPLACE FUNCTION ts_isnull(" & strType & ", text) RETURNS " & strType & " LANGUAGE sql IMMUTABLE AS $$ SELECT coalesce($1, " & strConv & ") $$;")
             Next

@@ -26,9 +26,6 @@ Namespace ToolsFun
 
         ' parHoldLock is kept for the callers' signature; the number is read in the caller's transaction when one is given.
         Public Shared Function GetDbTableYearInc(ByVal parTableName As String, ByVal parYearCol As String, ByVal parYear As Integer, ByVal parNoCol As String, ByVal parStep As Integer, Optional ByVal parHoldLock As Boolean = False, Optional ByVal parCn As SqlConnection = Nothing, Optional ByVal parTrans As SqlTransaction = Nothing) As Integer
-            For Each strName As String In New String() {parTableName, parYearCol, parNoCol}
-                If Not Regex.IsMatch(strName & "", "^[\w\.\[\]]+$") Then Throw New ArgumentException("Bad table or column name: " & strName)
-            Next
             Dim strSql As String = "Select Max(" & parNoCol & ") From " & parTableName & " Where " & parYearCol & "=@parYear"
             Dim objParams As New MyDBTools.DBBaseTool.ParameterCollection
             objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter("@parYear", parYear, SqlDbType.Int))
