@@ -99,7 +99,13 @@ Public Class CDCFun
         If parSqlCn Is Nothing Then parSqlCn = MyDBTools.DBSQLTool.NewCn(Nothing)
         ' The detail table is built on parSqlCn, and the query below reads it through the same
         ' connection, so both steps must share it.
-        Dim wsDSTableName As String = DB.CDCFun.DAT.BaseFun.CreatePayDetailTmpDT(wstEndDate, Nothing, parAcmYear, Nothing, Nothing, Nothing, Nothing, Nothing, parWorkDepCode, parRptFlag, "##_TD", parSqlCn)
+        Dim wsDSTableName As String
+        Try
+            wsDSTableName = DB.CDCFun.DAT.BaseFun.CreatePayDetailTmpDT(wstEndDate, Nothing, parAcmYear, Nothing, Nothing, Nothing, Nothing, Nothing, parWorkDepCode, parRptFlag, "##_TD", parSqlCn)
+        Catch ex As Exception
+            MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+            Throw
+        End Try
         Dim wstSql As New Text.StringBuilder
         Dim vblnHadVal As Boolean = False
         Dim wintAcvOutlayYear As Integer
@@ -348,7 +354,7 @@ Public Class CDCFun
             .Append("            , IsNull(PV1.acvSubNo, IsNull(PV.acvSubNo, 0)) As acvSubNo " & vbCrLf)
             .Append("            , IsNull(PV1.acpPayNo1, 0) As acpPayNo1 " & vbCrLf)
             .Append("            , IsNull(PV1.acvSubNo1, 0) As acvSubNo1 " & vbCrLf)
-            .Append("            , IsNull(PV1.acmNoPrv, IsNull(PV.acmNoPrv, IsNull(V2.acmNoPrv, IsNull(V1.acmNoPrv, V.acmNoPrv)))) As acmNoPrv " & vbCrLf)
+            .Append("            , IsNull(PV1.acmNoPrv, IsNull(PV.acmNoPrv, IsNull(V2.acmNoPrv, IsNull(V1.acmNoPrv, IsNull(V.acmNoPrv, 0))))) As acmNoPrv " & vbCrLf)
             ' The pay name follows the same deepest-first rule: payment, level-2 main, level-1
             ' main, then main.
             .Append("            , IsNull(IsNull(IsNull(P.acpPayName , M2.acmPayName), M1.acmPayName), V.acmPayName) As acmPayName " & vbCrLf)
@@ -392,7 +398,7 @@ Public Class CDCFun
                 .Append("       R.actKeys, E.PayName, R.PrjCaseKeys" & vbCrLf)
                 .Append("       FROM ficEntrustData E " & vbCrLf)
                 .Append("       JOIN RelActEntrustDtl R ON LTRIM(E.prjYear) + ':'+ LTRIM(E.prjCaseNo) = R.PrjCaseKeys" & vbCrLf)
-                ' DS already replaces nulls in the middle parts with 0, so this key follows the
+                ' DS already replaces nulls in the parts after acvNo with 0, so this key follows the
                 ' same thirteen-part format used in GetDataForGrpSetting.
                 .Append("        ) E ON E.actKeys = LTRIM(DS.acmYear)+':'+LTRIM(DS.acmNo)+':'+ LTRIM(DS.acvNo)" & vbCrLf)
                 .Append("                        +':'+LTRIM(DS.acmNo1)+':'+ LTRIM(DS.acvNo1)" & vbCrLf)

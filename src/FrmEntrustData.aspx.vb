@@ -39,7 +39,7 @@ Partial Public Class FrmEntrustData
             BtnDelete.Attributes.Add("onclick", "if(confirm('是否確定刪除本筆資料的設定?')) return confirm('確定要永久刪除本筆資料的設定?'); else return false;")
             btnSetAcmWordNumPayName.Attributes.Add("onclick", "if(confirm('是否確定將本畫面資料套用同動支編號且同廠商名稱??')) return confirm('是否確定將本畫面資料套用同動支編號且同廠商名稱?'); else return false;")
             btnSetAcmWordNum.Attributes.Add("onclick", "if(confirm('是否確定將本畫面資料套用同動支編號?')) return confirm('是否確定將本畫面資料套用同動支編號?'); else return false;")
-            LBAcmWordNum.Text = objNVCParams("acmWordNum") & "-" & Val(objNVCParams("acmNo1") & "") & "-" & Val(objNVCParams("acpPayNo") & "")
+            LBAcmWordNum.Text = HttpUtility.HtmlEncode(objNVCParams("acmWordNum") & "") & "-" & Val(objNVCParams("acmNo1") & "") & "-" & Val(objNVCParams("acpPayNo") & "")
             LoadData()
             BtnSaveStatus()
         End If
@@ -317,7 +317,7 @@ Partial Public Class FrmEntrustData
         dr(DAT.DataModule.RelActEntrustDtl.TableColName.ActKeys) = DB.BeltaLor.DAT.BeltaLor.GetActKeys(objNVCParams)
         Dim intPrjCaseNo As Integer = Val(GetCtrlVal("TBPrjCaseNo"))
         If intPrjCaseNo = 0 Then
-            intPrjCaseNo = ToolsFun.MsDbFun.GetDbTableYearInc("ficSubsidyData", "prjYear", intDefPrjYear, DAT.DataModule.ficEntrustData.TableColName.prjCaseNo, 1, False, Nothing, Nothing)
+            intPrjCaseNo = ToolsFun.MsDbFun.GetDbTableYearInc("ficEntrustData", "prjYear", intDefPrjYear, DAT.DataModule.ficEntrustData.TableColName.prjCaseNo, 1, False, Nothing, Nothing)
             SetCtrlVal("TBPrjCaseNo", intPrjCaseNo)
         End If
         dr(DAT.DataModule.RelActSubSidyDtl.TableColName.PrjCaseKeys) = intDefPrjYear & ":" & intPrjCaseNo
@@ -351,7 +351,7 @@ Partial Public Class FrmEntrustData
             For Each dr As DataRow In parDT.Rows
                 If Val(dr(DAT.DataModule.ficEntrustData.TableColName.prjYear) & "") = False Then dr(DAT.DataModule.ficEntrustData.TableColName.prjYear) = intDefPrjYear
                 If Val(dr(DAT.DataModule.ficEntrustData.TableColName.prjCaseNo) & "") = False Then
-                    dr(DAT.DataModule.ficEntrustData.TableColName.prjCaseNo) = ToolsFun.MsDbFun.GetDbTableYearInc("ficSubsidyData", "prjYear", intDefPrjYear, DAT.DataModule.ficEntrustData.TableColName.prjCaseNo, 1, False, Nothing, Nothing)
+                    dr(DAT.DataModule.ficEntrustData.TableColName.prjCaseNo) = ToolsFun.MsDbFun.GetDbTableYearInc("ficEntrustData", "prjYear", intDefPrjYear, DAT.DataModule.ficEntrustData.TableColName.prjCaseNo, 1, False, Nothing, Nothing)
                 End If
             Next
         End If
@@ -407,7 +407,7 @@ Partial Public Class FrmEntrustData
             LoadData()
 
         Catch ex As Exception
-            TransSQL.Rollback()
+            If TransSQL.Connection IsNot Nothing Then TransSQL.Rollback()
             WebMsgBox.Show(ex.Message)
         End Try
         If blnIsNewDBConnection Then
@@ -437,7 +437,7 @@ Partial Public Class FrmEntrustData
                 WebMsgBox.Show("資料設定刪除成功。")
                 LoadData()
             Catch ex As Exception
-                TransSQL.Rollback()
+                If TransSQL.Connection IsNot Nothing Then TransSQL.Rollback()
                 WebMsgBox.Show(ex.Message)
             End Try
             If blnIsNewDBConnection Then
@@ -603,7 +603,7 @@ Partial Public Class FrmEntrustData
                 If blnIsNewDBConnection Then parSqlTrans.Commit()
                 Return "Y"
             Catch ex As Exception
-                If blnIsNewDBConnection Then parSqlTrans.Rollback()
+                If blnIsNewDBConnection Then parSqlTrans.Rollback() Else Throw
                 WebMsgBox.Show(ex.Message)
                 Return "N"
             Finally
@@ -786,6 +786,7 @@ Partial Public Class FrmEntrustData
 
                         AccPass(dtRelActEntrustDtl, CmSql, TransSQL, CnSql)
                     Else
+                        dt = DataCollection()
                         Dim intNewNo As Integer
                         intNewNo = ToolsFun.MsDbFun.GetDbTableYearInc("ficEntrustData", DB.BeltaLor.DAT.DataModule.ficEntrustData.TableColName.prjYear, intDefPrjYear, DB.BeltaLor.DAT.DataModule.ficEntrustData.TableColName.prjCaseNo, 1, False, Nothing, Nothing)
                         strFicPrjCaseKeys = intDefPrjYear & ":" & intNewNo
@@ -814,7 +815,7 @@ Partial Public Class FrmEntrustData
                 WebMsgBox.Show("動支編號" & objNVCParams("acmWordNum") & "整筆資料套用設定成功。")
                 LoadData()
             Catch ex As Exception
-                TransSQL.Rollback()
+                If TransSQL.Connection IsNot Nothing Then TransSQL.Rollback()
                 WebMsgBox.Show(ex.Message)
             End Try
 

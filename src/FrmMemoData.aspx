@@ -7,12 +7,7 @@
     <script type="text/javascript">
         function fnCallSearchDialog() {
             var strText = window.prompt('請輸入要尋找的註記內容', '');
-            var objFind = document.getElementById('TBFindSql');
-            if (strText == null || strText == '') {
-                objFind.value = '';
-            } else {
-                objFind.value = " And memo Like '%" + strText.replace(/'/g, "''") + "%'";
-            }
+            document.getElementById('TBFindSql').value = (strText == null ? '' : strText);
         }
     </script>
 </head>

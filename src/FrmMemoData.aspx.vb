@@ -346,13 +346,20 @@ Public Class FrmMemoData
     End Sub
 
     Private Function LoadGrid1Data(Optional ByVal parMemoYear As Integer = Nothing, Optional ByVal parMemoNo As Integer = Nothing, Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing, Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing) As DataTable
+        '排序只接受 DataGrid1 欄位的排序運算式加 ASC/DESC；尋找內容以參數傳入
+        If Not DataGrid1.Columns.Cast(Of DataGridColumn).Any(Function(c) c.SortExpression <> "" AndAlso (parOrderTxt = c.SortExpression & " ASC" OrElse parOrderTxt = c.SortExpression & " DESC")) Then parOrderTxt = ""
+        Dim pars As New MyDBTools.DBBaseTool.ParameterCollection
+        If parWhereTxt & "" <> "" Then
+            pars.Add(MyDBTools.DBSQLTool.GetSqlParameter("@parFindMemo", "%" & parWhereTxt & "%", SqlDbType.NVarChar))
+            parWhereTxt = " And memo Like @parFindMemo "
+        End If
         If (parOrderTxt & "" = "") Then
             parOrderTxt = " memoNo Desc " '預設為以登記編號進行遞減排序
         End If
         If strDefRptFlag = "07" Then
-            Return DB.BeltaLor.DAT.DAL.ficSubsidyMemo.GetSelectDT(intDefYear, parMemoNo, parSelectTxt, parWhereTxt, parOrderTxt, , parSqlCm, parSqlCn, parSqlTrans)
+            Return DB.BeltaLor.DAT.DAL.ficSubsidyMemo.GetSelectDT(intDefYear, parMemoNo, parSelectTxt, parWhereTxt, parOrderTxt, pars, parSqlCm, parSqlCn, parSqlTrans)
         Else
-            Return DB.BeltaLor.DAT.DAL.ficEntrustMemo.GetSelectDT(intDefYear, parMemoNo, parSelectTxt, parWhereTxt, parOrderTxt, , parSqlCm, parSqlCn, parSqlTrans)
+            Return DB.BeltaLor.DAT.DAL.ficEntrustMemo.GetSelectDT(intDefYear, parMemoNo, parSelectTxt, parWhereTxt, parOrderTxt, pars, parSqlCm, parSqlCn, parSqlTrans)
         End If
 
 
@@ -498,7 +505,7 @@ Public Class FrmMemoData
 
             For Each oRow As DataRow In dtMain.Rows
                 oRow("memoModifyUser") = strDefUserName
-                oRow("memoModifyDTime") = oRow("memoCreateDTime")
+                oRow("memoModifyDTime") = Format(DateTime.Now, "yyyy/MM/dd HH:mm:ss")
                 oRow("memoShareFlag") = "1"
                 oRow("memoDelFlag") = "0"
                 oRow("memoEditFlag") = "0"

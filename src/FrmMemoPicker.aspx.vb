@@ -126,7 +126,7 @@ Partial Public Class FrmMemoPicker
     Private Sub CloseWindow(ByVal parMemoKeys As String)
         Dim page As System.Web.UI.Page = CType(System.Web.HttpContext.Current.Handler, System.Web.UI.Page)
         Dim cs As System.Web.UI.ClientScriptManager = page.ClientScript
-        Dim cstext As String = " fnGetInfo('" & parMemoKeys & "');window.close();"
+        Dim cstext As String = " fnGetInfo('" & HttpUtility.JavaScriptStringEncode(parMemoKeys) & "');window.close();"
         Dim clientScriptType As Type = page.GetType()
         If Not cs.IsStartupScriptRegistered(clientScriptType, "close") Then
             cs.RegisterStartupScript(clientScriptType, "close", cstext, True)

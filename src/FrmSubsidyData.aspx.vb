@@ -29,7 +29,7 @@ Partial Class FrmSubsidyData
             BtnDelete.Attributes.Add("onclick", "if(confirm('是否確定刪除本筆資料的設定?')) return confirm('確定要永久刪除本筆資料的設定?'); else return false;")
             btnSetAcmWordNumPayName.Attributes.Add("onclick", "if(confirm('是否確定將本畫面資料套用同動支編號且同廠商名稱??')) return confirm('是否確定將本畫面資料套用同動支編號且同廠商名稱?'); else return false;")
             btnSetAcmWordNum.Attributes.Add("onclick", "if(confirm('是否確定將本畫面資料套用同動支編號?')) return confirm('是否確定將本畫面資料套用同動支編號?'); else return false;")
-            LBAcmWordNum.Text = objNVCParams("acmWordNum") & "-" & Val(objNVCParams("acmNo1") & "") & "-" & Val(objNVCParams("acpPayNo") & "")
+            LBAcmWordNum.Text = HttpUtility.HtmlEncode(objNVCParams("acmWordNum") & "") & "-" & Val(objNVCParams("acmNo1") & "") & "-" & Val(objNVCParams("acpPayNo") & "")
             TBOulName.Text = objNVCParams("acmPayName") & "" '廠商名稱
             TBacmMemo.Text = HttpUtility.UrlDecode(objNVCParams("acmMemo") & "", System.Text.Encoding.UTF8) '摘要
             LoadData()
@@ -135,7 +135,7 @@ Partial Class FrmSubsidyData
             .Item(DB.BeltaLor.DAT.DataModule.ficSubsidyData.TableColName.finish_n) = DB.BeltaLor.DAT.BeltaLor.ConvetBoolenToRptString(MyWebTools.ObjCtrlTool.GetCtrlVal("CBfinish_n") & "")
             '是否納入受補助單位預算
             Dim str_bgt As String = MyWebTools.ObjCtrlTool.GetCtrlVal("CBbgt") & ""
-            If str_bgt <> "" Then
+            If str_bgt = "True" Then
                 .Item(DB.BeltaLor.DAT.DataModule.ficSubsidyData.TableColName.bgt_y) = ""
                 .Item(DB.BeltaLor.DAT.DataModule.ficSubsidyData.TableColName.bgt_n) = ""
             Else
@@ -146,7 +146,7 @@ Partial Class FrmSubsidyData
             .Item(DB.BeltaLor.DAT.DataModule.ficSubsidyData.TableColName.unfinishmemo) = MyWebTools.ObjCtrlTool.GetCtrlVal("TBunfinishmemo") & ""
             '是否派員就地抽查
             str_bgt = MyWebTools.ObjCtrlTool.GetCtrlVal("CBcheck") & ""
-            If str_bgt <> "" Then
+            If str_bgt = "True" Then
                 .Item(DB.BeltaLor.DAT.DataModule.ficSubsidyData.TableColName.check_y) = ""
                 .Item(DB.BeltaLor.DAT.DataModule.ficSubsidyData.TableColName.check_n) = ""
             Else
@@ -418,7 +418,7 @@ Partial Class FrmSubsidyData
             BtnSaveStatus()
             LoadData()
         Catch ex As Exception
-            SqlTrans.Rollback()
+            If SqlTrans.Connection IsNot Nothing Then SqlTrans.Rollback()
             MyWebTools.WebMsgBox.Show(ex.Message)
         End Try
         If blnConnClose = True Then
@@ -449,7 +449,7 @@ Partial Class FrmSubsidyData
                 MyWebTools.WebMsgBox.Show("資料設定刪除成功。")
                 LoadData()
             Catch ex As Exception
-                objSqlTrans.Rollback()
+                If objSqlTrans.Connection IsNot Nothing Then objSqlTrans.Rollback()
                 MyWebTools.WebMsgBox.Show(ex.Message)
             End Try
             If blnConnClose = True Then
@@ -580,7 +580,7 @@ Partial Class FrmSubsidyData
 
             Try
                 DB.BeltaLor.DAT.DAL.RelActSubSidyDtl.AutoUpdateDataToDBSrv(parDT, MyAutoUpdateDBData.EnumClass.SqlDMLType.Update, parSqlCm, parSqlCn, parSqlTrans)
-                If Not String.IsNullOrEmpty(strSendFicDataToReportTable) OrElse strSendFicDataToReportTable = "1" Then
+                If String.IsNullOrEmpty(strSendFicDataToReportTable) OrElse strSendFicDataToReportTable = "1" Then
                     DB.BeltaLor.DAT.BeltaLor.AutoSavePassDataToReport7(parDT.Rows(0)("actKeys"), parDT.Rows(0)("prjCaseKeys"), parSqlCn, parSqlTrans)
                 End If
                 If blnConnClose = True Then
@@ -590,9 +590,18 @@ Partial Class FrmSubsidyData
             Catch ex As Exception
                 If blnConnClose = True Then
                     parSqlTrans.Rollback()
+                Else
+                    Throw
                 End If
                 MyWebTools.WebMsgBox.Show(ex.Message)
                 AccPass = "N"
+            Finally
+                If blnConnClose = True Then
+                    parSqlCm.Dispose()
+                    parSqlTrans.Dispose()
+                    parSqlCn.Close()
+                    parSqlCn.Dispose()
+                End If
             End Try
         Else
             Return "無資料可以審核。"
@@ -725,7 +734,8 @@ Partial Class FrmSubsidyData
                         AccPass(objActRelDT, objSqlCm, objSqlTrans, objSqlCn)
                     Else
                         '沒設定輸出過資料，要新增資料，需要先備好KEY
-                        Dim intPrjCaseNo As Integer = ToolsFun.MsDbFun.GetDbTableYearInc("ficEntrustData", DB.BeltaLor.DAT.DataModule.ficSubsidyData.TableColName.prjYear, intDefPrjYear, DB.BeltaLor.DAT.DataModule.ficSubsidyData.TableColName.prjCaseNo, 1)
+                        objUpdateDT = DataCollection()
+                        Dim intPrjCaseNo As Integer = ToolsFun.MsDbFun.GetDbTableYearInc("ficSubsidyData", DB.BeltaLor.DAT.DataModule.ficSubsidyData.TableColName.prjYear, intDefPrjYear, DB.BeltaLor.DAT.DataModule.ficSubsidyData.TableColName.prjCaseNo, 1)
                         strPrjCaseKeys = intDefPrjYear & ":" & intPrjCaseNo
                         '調整要新增的資料
                         For Each aDR As DataRow In objUpdateDT.Rows
@@ -758,7 +768,7 @@ Partial Class FrmSubsidyData
                 MyWebTools.WebMsgBox.Show("動支編號" & objNVCParams("acmWordNum") & "整筆資料套用設定成功。")
                 LoadData()
             Catch ex As Exception
-                objSqlTrans.Rollback()
+                If objSqlTrans.Connection IsNot Nothing Then objSqlTrans.Rollback()
                 MyWebTools.WebMsgBox.Show(ex.Message)
             End Try
             If blnConnClose = True Then

@@ -43,6 +43,8 @@ Namespace Tests
             Check.Contains("LightPink", objBrowser.Node("TBPayName").GetAttributeValue("style", ""), "pink")
             Check.Equal("", objBrowser.Value("TBPrjCaseNo"), "no case")
             Check.IsTrue(objBrowser.Enabled("BtnAdd") AndAlso Not objBrowser.Enabled("BtnSave"), "Add on, Save off")
+            objBrowser.Open(strUrl.Replace("A001", Uri.EscapeDataString("A<B>")))
+            Check.Equal("A<B>-0-0", objBrowser.Value("LBAcmWordNum"), "document number shown as text")
         End Sub
 
         <Test>
@@ -131,6 +133,13 @@ Namespace Tests
             objBrowser.Tick("CBAccPass", False).PostBack("CBAccPass")
             Check.Contains("取消審核成功", objBrowser.Alerts())
             Check.Equal("0", Db.Scalar("Select PassFlag From RelActEntrustDtl"), "taken back")
+        End Sub
+
+        <Test>
+        Public Sub Approval_OfALineWithoutCase_TakesTheNextEntrustNumber()
+            Db.Exec("Insert Into ficEntrustData (prjYear, prjCaseNo) Values (112, 1)")
+            objBrowser.Open(strUrl & "&mod=2").Tick("CBAccPass").PostBack("CBAccPass")
+            Check.Equal("2", objBrowser.Value("TBPrjCaseNo"), "next number of the entrust cases")
         End Sub
 
         <Test>

@@ -49,6 +49,7 @@ Namespace Tests
             Check.Equal("註記內容1", objBrowser.Value("ctl_Memo"), "selected row shown")
             objBrowser.Click("BtnEdit").SetText("ctl_Memo", "改過的註記").Click("BtnSave")
             Check.Equal("改過的註記", Db.Scalar("Select memo From ficEntrustMemo Where memoNo=1"), "updated")
+            Check.Equal(Format(Now, "yyyy/MM/dd"), Left(Db.Scalar("Select memoModifyDTime From ficEntrustMemo Where memoNo=1"), 10), "time of the change")
             objBrowser.Click("BtnDelete")
             Check.Contains("資料刪除成功。", objBrowser.Alerts())
             Check.Equal("2", Db.Scalar("Select memoNo From ficEntrustMemo"), "deleted")
@@ -76,14 +77,15 @@ Namespace Tests
             Check.Contains("註記內容3", GridMemos(), "on its page")
             objBrowser.Open("FrmMemoData.aspx?rptflag=6").ClickLink(objBrowser.Links("DataGrid1").Last)
             Check.Equal("註記內容2,註記內容1", GridMemos(), "second page")
-            objBrowser.ClickLink(objBrowser.Links("DataGrid1").First(Function(a) a.InnerText.Contains("建立者")))
-            Check.Contains("建立者▲", objBrowser.Node("DataGrid1").InnerText, "sorted up")
+            objBrowser.ClickLink(objBrowser.Links("DataGrid1").First(Function(a) a.InnerText.Contains("註記內容")))
+            Check.Contains("註記內容▲", objBrowser.Node("DataGrid1").InnerText, "sorted up")
+            Check.Equal("註記內容8,註記內容9", GridMemos(), "second page of the texts in order")
         End Sub
 
         <Test>
         Public Sub MemoData_SearchDialogNarrowsTheList()
             AddMemos("ficEntrustMemo", 3)
-            objBrowser.SignIn().Open("FrmMemoData.aspx?rptflag=6").SetText("TBFindSql", " And memo Like '%容2%'").Click("BtnSearch")
+            objBrowser.SignIn().Open("FrmMemoData.aspx?rptflag=6").SetText("TBFindSql", "容2").Click("BtnSearch")
             Check.Equal("註記內容2", GridMemos(), "found")
         End Sub
 

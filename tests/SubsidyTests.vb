@@ -25,6 +25,8 @@ Namespace Tests
             objBrowser.Open(strUrl)
             Check.Equal("B001-0-0", objBrowser.Value("LBAcmWordNum"), "document")
             Check.Equal("丙協會|補助摘要", objBrowser.Value("TBOulName") & "|" & objBrowser.Value("TBacmMemo"), "payee and memo")
+            objBrowser.Open(strUrl.Replace("B001", Uri.EscapeDataString("B<C>")))
+            Check.Equal("B<C>-0-0", objBrowser.Value("LBAcmWordNum"), "document number shown as text")
         End Sub
 
         <Test>
@@ -92,6 +94,14 @@ Namespace Tests
             Check.Contains("本筆資料設定內容有其他核銷資料套用", objBrowser.Value("LBGrpSetMsg"), "shared case warned of")
             objBrowser.Click("btnSetAcmWordNum")
             Check.Equal("3|3", Db.Scalar("Select Count(*) From RelActSubSidyDtl Where PrjCaseKeys='112:1'") & "|" & Db.Scalar("Select Count(*) From ficReport7"), "every line of B001")
+        End Sub
+
+        <Test>
+        Public Sub SetAcmWordNum_OfALineWithoutCase_MakesANewSubsidyCase()
+            Db.Exec("Insert Into ficSubsidyData (prjYear, prjCaseNo, OulName) Values (112, 1, '丁基金會')")
+            objBrowser.Open(strUrl & "&mod=2").Tick("CBAccPass").PostBack("CBAccPass").Click("btnSetAcmWordNum")
+            Check.Contains("整筆資料套用設定成功", objBrowser.Alerts())
+            Check.Equal("112:2|丙協會|丁基金會", Db.Scalar("Select PrjCaseKeys From RelActSubSidyDtl") & "|" & Db.Scalar("Select OulName From ficSubsidyData Where prjCaseNo=2") & "|" & Db.Scalar("Select OulName From ficSubsidyData Where prjCaseNo=1"), "a new case of the form, the other case kept")
         End Sub
 
         <Test>
