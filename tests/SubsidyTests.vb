@@ -58,6 +58,21 @@ Namespace Tests
         End Sub
 
         <Test>
+        Public Sub Save_WithTheReportSettingOff_WritesNoReportRow()
+            Dim strConfig As String = IO.File.ReadAllText("src/web.config")
+            IO.File.WriteAllText("src/web.config", strConfig.Replace("""SendFicDataToReportTable"" value=""1""", """SendFicDataToReportTable"" value=""0"""))
+            Try
+                Threading.Thread.Sleep(2000)
+                objBrowser.SignIn()
+                SaveCase()
+                Check.Equal("1|0", Db.Scalar("Select Count(*) From RelActSubSidyDtl") & "|" & Db.Scalar("Select Count(*) From ficReport7"), "link saved, no report row")
+            Finally
+                IO.File.WriteAllText("src/web.config", strConfig)
+                Threading.Thread.Sleep(2000)
+            End Try
+        End Sub
+
+        <Test>
         Public Sub Edit_ShowsTheQuickMemoList_AndAnUploadedFileIsSavedAndListed()
             SaveCase()
             objBrowser.Open(strUrl).Click("BtnEdit")
