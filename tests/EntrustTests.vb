@@ -1,6 +1,6 @@
 Namespace Tests
 
-    ''' <summary>FrmEntrustData.aspx (job 1), driven over HTTP as a browser posts it.</summary>
+    ''' <summary>FrmEntrustData.aspx, driven over HTTP as a browser posts it.</summary>
     Public Class EntrustTests
 
         Friend Const strActKeys As String = "112:5:1:0:0:0:0:0:0:0:0:0:5"

@@ -1,6 +1,6 @@
 Namespace Tests
 
-    ''' <summary>Hot_News.aspx (job 8) and the lists: FrmChooseData, FrmEntrustDataPicker (jobs 5, 6) and FrmFileList (job 7).</summary>
+    ''' <summary>Hot_News.aspx and the lists: FrmChooseData, FrmEntrustDataPicker and FrmFileList.</summary>
     Public Class ListTests
 
         Private ReadOnly objBrowser As New Browser

@@ -1,6 +1,6 @@
 Namespace Tests
 
-    ''' <summary>FrmMemoData.aspx and FrmMemoPicker.aspx (jobs 3 and 4), and a page opened from a menu (job 10).</summary>
+    ''' <summary>FrmMemoData.aspx and FrmMemoPicker.aspx, and a page opened from a menu.</summary>
     Public Class MemoTests
 
         Private ReadOnly objBrowser As New Browser

@@ -1,6 +1,6 @@
 Namespace Tests
 
-    ''' <summary>FrmSubsidyData.aspx (job 2), driven over HTTP as a browser posts it.</summary>
+    ''' <summary>FrmSubsidyData.aspx, driven over HTTP as a browser posts it.</summary>
     Public Class SubsidyTests
 
         Private Const strActKeys As String = "112:7:1:0:0:0:0:0:0:0:0:0:7"
