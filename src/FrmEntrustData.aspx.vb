@@ -46,7 +46,7 @@ Partial Public Class FrmEntrustData
     End Sub
 
 
-    Private Sub FrmSubsidyData_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
+    Private Sub FrmEntrustData_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
         Dim strAccPass As String = IIf(GetCtrlVal("CBAccPass") = "True", "1", "0")
         If objNVCParams("mod") & "" <> "2" AndAlso strAccPass = "1" Then
             BtnAdd.Enabled = False
@@ -159,14 +159,14 @@ Partial Public Class FrmEntrustData
             .Item(DAT.DataModule.ficEntrustData.TableColName.memo1) = GetCtrlVal("TBmemo1") & ""  '備註   
 
             .Item(DAT.DataModule.ficEntrustData.TableColName.PassFlag) = IIf(GetCtrlVal("CBAccPass") & "" = "True", "1", "0")
-            Dim strMagTool As String = GetCtrlToolTip("CBAccPass")
-            If strMagTool.IndexOf("│") >= 0 Then
-                .Item(DAT.DataModule.ficEntrustData.TableColName.PassUser) = strMagTool.Split("│")(1)
-                Dim strPassDate As String = strMagTool.Split("│")(0)
+            Dim strMyToolTip As String = GetCtrlToolTip("CBAccPass")
+            If strMyToolTip.IndexOf("│") >= 0 Then
+                .Item(DAT.DataModule.ficEntrustData.TableColName.PassUser) = strMyToolTip.Split("│")(1)
+                Dim strPassDate As String = strMyToolTip.Split("│")(0)
                 strPassDate = ToolsFun.WebDateFun.StrToDate(strPassDate, 0) & ""
                 If strPassDate <> Nothing Then .Item(DAT.DataModule.ficEntrustData.TableColName.PassDate) = strPassDate
             Else
-                .Item(DAT.DataModule.ficEntrustData.TableColName.PassUser) = strMagTool
+                .Item(DAT.DataModule.ficEntrustData.TableColName.PassUser) = strMyToolTip
             End If
         End With
     End Sub
@@ -326,12 +326,12 @@ Partial Public Class FrmEntrustData
         dr(DAT.DataModule.RelActSubSidyDtl.TableColName.ModifyUser) = strDefLoginUserName
         dr(DAT.DataModule.RelActSubSidyDtl.TableColName.ModifyDTime) = dr(DAT.DataModule.RelActSubSidyDtl.TableColName.CreateDTime)
         dr(DAT.DataModule.RelActSubSidyDtl.TableColName.PassFlag) = IIf(GetCtrlVal("CBAccPass") & "" = "True", "1", "0")
-        Dim strMagTool As String = GetCtrlToolTip("CBAccPass")
+        Dim strMyToolTip As String = GetCtrlToolTip("CBAccPass")
         Dim strPassDate As String = ""
         Dim strPassUser As String = ""
-        If strMagTool.IndexOf("│") >= 0 AndAlso strMagTool.Replace("│", "") <> "" Then
-            strPassDate = strMagTool.Split("│")(0)
-            strPassUser = strMagTool.Split("│")(1)
+        If strMyToolTip.IndexOf("│") >= 0 AndAlso strMyToolTip.Replace("│", "") <> "" Then
+            strPassDate = strMyToolTip.Split("│")(0)
+            strPassUser = strMyToolTip.Split("│")(1)
         Else
             strPassDate = Format(Now(), "yyyy/MM/dd")
             strPassUser = strDefLoginUserName
@@ -343,7 +343,7 @@ Partial Public Class FrmEntrustData
         Return dt
     End Function
 
-    Private Sub CheckRelActSubSidyDtlDT(ByRef parDT As DataTable)
+    Private Sub CheckRelActEntrustDtlDT(ByRef parDT As DataTable)
     End Sub
 
     Private Sub CheckficEntrustDataDT(ByRef parDT As DataTable)

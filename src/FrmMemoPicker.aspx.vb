@@ -234,18 +234,18 @@ Partial Public Class FrmMemoPicker
 
         Dim Chk As CheckBox
         Dim strRowFilter As String = ""
-        Dim strCustID As String = ""
-        Dim strCustName As String = ""
+        Dim strMemoYear As String = ""
+        Dim strMemoNo As String = ""
         Dim dr As DataRow
 
         For Each R As GridViewRow In GridView2.Rows
             Chk = ObjCtrlTool.FindCtrl(R, "CBdgSelect")
             If Chk IsNot Nothing Then
                 If Chk.Checked Then
-                    strCustID = ObjCtrlTool.GetCtrlVal(R, "LBdgMemoYear")
-                    strCustName = ObjCtrlTool.GetCtrlVal(R, "LBdgMemoNo")
+                    strMemoYear = ObjCtrlTool.GetCtrlVal(R, "LBdgMemoYear")
+                    strMemoNo = ObjCtrlTool.GetCtrlVal(R, "LBdgMemoNo")
 
-                    strRowFilter = "memoYear=" & strCustID & " And memoNo=" & strCustName
+                    strRowFilter = "memoYear=" & strMemoYear & " And memoNo=" & strMemoNo
                     dtSelected.DefaultView.RowFilter = strRowFilter
                     If dtSelected.DefaultView.Count > 0 Then
                         dr = dtSelected.DefaultView.ToTable.Rows(0)
@@ -333,18 +333,18 @@ Partial Public Class FrmMemoPicker
 
         Dim Chk As CheckBox
         Dim strRowFilter As String = ""
-        Dim strCustID As String = ""
-        Dim strCustName As String = ""
+        Dim strMemoYear As String = ""
+        Dim strMemoNo As String = ""
         Dim dr As DataRow
 
         For Each R As GridViewRow In GridView1.Rows
             Chk = ObjCtrlTool.FindCtrl(R, "CBdgSelect")
             If Chk IsNot Nothing Then
                 If Chk.Checked Then
-                    strCustID = ObjCtrlTool.GetCtrlVal(R, "LBdgMemoYear")
-                    strCustName = ObjCtrlTool.GetCtrlVal(R, "LBdgMemoNo")
+                    strMemoYear = ObjCtrlTool.GetCtrlVal(R, "LBdgMemoYear")
+                    strMemoNo = ObjCtrlTool.GetCtrlVal(R, "LBdgMemoNo")
 
-                    strRowFilter = "memoYear=" & strCustID & " And memoNo=" & strCustName
+                    strRowFilter = "memoYear=" & strMemoYear & " And memoNo=" & strMemoNo
                     dtUnSelected.DefaultView.RowFilter = strRowFilter
                     If dtUnSelected.DefaultView.Count > 0 Then
                         dr = dtUnSelected.DefaultView.ToTable.Rows(0)

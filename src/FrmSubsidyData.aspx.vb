@@ -176,7 +176,7 @@ Partial Class FrmSubsidyData
         End With
     End Sub
 
-    Private Sub LoadRelEntrustMemo()
+    Private Sub LoadRelSubSidyMemo()
         Dim intPrjCaseNo As Integer = Val(MyWebTools.ObjCtrlTool.GetCtrlVal("TBPrjCaseNo"))
         Dim strActKeys As String = DB.BeltaLor.DAT.BeltaLor.GetActKeys(objNVCParams)
         Dim strPrjCaseKeys As String = intDefPrjYear & ":" & intPrjCaseNo
@@ -250,7 +250,7 @@ Partial Class FrmSubsidyData
             MyWebTools.ObjCtrlTool.SetCtrlVal("CBAccPass", Val(objDR(DB.BeltaLor.DAT.DataModule.RelActSubSidyDtl.TableColName.PassFlag) & ""))
             MyWebTools.ObjCtrlTool.SetCtrlToolTip("CBAccPass", objDR(DB.BeltaLor.DAT.DataModule.RelActSubSidyDtl.TableColName.PassDate) & "│" & objDR(DB.BeltaLor.DAT.DataModule.RelActSubSidyDtl.TableColName.PassUser))
             '載入關聯資料
-            LoadRelEntrustMemo()
+            LoadRelSubSidyMemo()
             '載入附件資料
             Dim objFileManager As Sys.FileUploadManager.ServerControl.FileUploadManagerX = FindControl("FileUploadManagerX1")
             If objFileManager IsNot Nothing Then
@@ -394,9 +394,9 @@ Partial Class FrmSubsidyData
                 'SaveControlData
                 strAttachFilesCode = objFileUploadManagerX1.Key
                 Dim strCreateUserName As String = Sys.BusinessLayer.Info.SysSessions.default_UserName
-                Dim strCreateUserNo As Integer = Val(Sys.BusinessLayer.Info.SysSessions.default_UserNo)
+                Dim intCreateUserNo As Integer = Val(Sys.BusinessLayer.Info.SysSessions.default_UserNo)
                 Dim objFileUploadManagerData As New Sys.FileUploadManager.FileUploadManagerData With {.CreateUserName = strCreateUserName,
-                    .CreateUserNo = strCreateUserNo}
+                    .CreateUserNo = intCreateUserNo}
                 objFileUploadManagerX1.Save(objFileUploadManagerData, SqlTrans)
             End If
             If objActRelDT.Columns.Contains("attachFilesCode") AndAlso objActRelDT.Rows.Count > 0 Then
