@@ -105,13 +105,13 @@ Partial Public Class FrmEntrustData
         Dim dt As DataTable = DB.BeltaLor.DAT.DAL.ficEntrustData.GetEmptyDT()
         Dim dr As DataRow
         dr = dt.NewRow()
-        dr(DAT.DataModule.ficSubsidyData.TableColName.prjYear) = intDefPrjYear
+        dr(DAT.DataModule.ficEntrustData.TableColName.prjYear) = intDefPrjYear
         Dim intPrjCaseNo As Integer = Val(GetCtrlVal("TBPrjCaseNo"))
         If intPrjCaseNo = 0 Then
             intPrjCaseNo = ToolsFun.MsDbFun.GetDbTableYearInc("ficEntrustData", "prjYear", intDefPrjYear, DAT.DataModule.ficEntrustData.TableColName.prjCaseNo, 1, False, Nothing, Nothing)
             SetCtrlVal("TBPrjCaseNo", intPrjCaseNo)
         End If
-        dr(DAT.DataModule.ficSubsidyData.TableColName.prjCaseNo) = intPrjCaseNo
+        dr(DAT.DataModule.ficEntrustData.TableColName.prjCaseNo) = intPrjCaseNo
         dr(DAT.DataModule.ficEntrustData.TableColName.PayName) = GetCtrlVal("TBPayName") & ""  '受款人
         dr(DAT.DataModule.ficEntrustData.TableColName.acmMemo) = GetCtrlVal("TBacmMemo") & ""
 
@@ -255,14 +255,14 @@ Partial Public Class FrmEntrustData
                 SetCtrlToolTip("CBAccPass", .Item(DAT.DataModule.ficEntrustData.TableColName.PassDate) & "│" & .Item(DAT.DataModule.ficEntrustData.TableColName.PassUser))
                 Dim objFileUploadManagerX As Sys.FileUploadManager.ServerControl.FileUploadManagerX = FindControl("FileUploadManagerX1")
                 If objFileUploadManagerX IsNot Nothing Then
-                    If .Item(DAT.DataModule.ficEntrustData.TableColName.attachFilesCode) & "" = "" Then
+                    If .Item(DAT.DataModule.RelActEntrustDtl.TableColName.attachFilesCode) & "" = "" Then
                         objFileUploadManagerX.Start()
                     Else
-                        objFileUploadManagerX.LoadKey(.Item(DAT.DataModule.ficEntrustData.TableColName.attachFilesCode) & "")
+                        objFileUploadManagerX.LoadKey(.Item(DAT.DataModule.RelActEntrustDtl.TableColName.attachFilesCode) & "")
                     End If
                 End If
                 Dim objFileUploadedList1 = CType(FindControl("FileUploadedList1"), Sys.FileUploadManager.ServerControl.FileUploadedList)
-                If objFileUploadedList1 IsNot Nothing Then objFileUploadedList1.Key = .Item(DAT.DataModule.ficEntrustData.TableColName.attachFilesCode) & ""
+                If objFileUploadedList1 IsNot Nothing Then objFileUploadedList1.Key = .Item(DAT.DataModule.RelActEntrustDtl.TableColName.attachFilesCode) & ""
 
                 LoadRelEntrustMemo()
             End With
@@ -320,12 +320,12 @@ Partial Public Class FrmEntrustData
             intPrjCaseNo = ToolsFun.MsDbFun.GetDbTableYearInc("ficEntrustData", "prjYear", intDefPrjYear, DAT.DataModule.ficEntrustData.TableColName.prjCaseNo, 1, False, Nothing, Nothing)
             SetCtrlVal("TBPrjCaseNo", intPrjCaseNo)
         End If
-        dr(DAT.DataModule.RelActSubSidyDtl.TableColName.PrjCaseKeys) = intDefPrjYear & ":" & intPrjCaseNo
-        dr(DAT.DataModule.RelActSubSidyDtl.TableColName.CreateUser) = strDefLoginUserName
-        dr(DAT.DataModule.RelActSubSidyDtl.TableColName.CreateDTime) = Format(Now(), "yyyy/MM/dd HH:mm:ss")
-        dr(DAT.DataModule.RelActSubSidyDtl.TableColName.ModifyUser) = strDefLoginUserName
-        dr(DAT.DataModule.RelActSubSidyDtl.TableColName.ModifyDTime) = dr(DAT.DataModule.RelActSubSidyDtl.TableColName.CreateDTime)
-        dr(DAT.DataModule.RelActSubSidyDtl.TableColName.PassFlag) = IIf(GetCtrlVal("CBAccPass") & "" = "True", "1", "0")
+        dr(DAT.DataModule.RelActEntrustDtl.TableColName.PrjCaseKeys) = intDefPrjYear & ":" & intPrjCaseNo
+        dr(DAT.DataModule.RelActEntrustDtl.TableColName.CreateUser) = strDefLoginUserName
+        dr(DAT.DataModule.RelActEntrustDtl.TableColName.CreateDTime) = Format(Now(), "yyyy/MM/dd HH:mm:ss")
+        dr(DAT.DataModule.RelActEntrustDtl.TableColName.ModifyUser) = strDefLoginUserName
+        dr(DAT.DataModule.RelActEntrustDtl.TableColName.ModifyDTime) = dr(DAT.DataModule.RelActEntrustDtl.TableColName.CreateDTime)
+        dr(DAT.DataModule.RelActEntrustDtl.TableColName.PassFlag) = IIf(GetCtrlVal("CBAccPass") & "" = "True", "1", "0")
         Dim strMyToolTip As String = GetCtrlToolTip("CBAccPass")
         Dim strPassDate As String = ""
         Dim strPassUser As String = ""
@@ -336,9 +336,9 @@ Partial Public Class FrmEntrustData
             strPassDate = Format(Now(), "yyyy/MM/dd")
             strPassUser = strDefLoginUserName
         End If
-        dr(DAT.DataModule.RelActSubSidyDtl.TableColName.PassUser) = strPassUser
-        dr(DAT.DataModule.RelActSubSidyDtl.TableColName.PassDate) = strPassDate
-        dr(DAT.DataModule.RelActSubSidyDtl.TableColName.PassDTime) = dr(DAT.DataModule.RelActSubSidyDtl.TableColName.ModifyDTime) '入帳日期
+        dr(DAT.DataModule.RelActEntrustDtl.TableColName.PassUser) = strPassUser
+        dr(DAT.DataModule.RelActEntrustDtl.TableColName.PassDate) = strPassDate
+        dr(DAT.DataModule.RelActEntrustDtl.TableColName.PassDTime) = dr(DAT.DataModule.RelActEntrustDtl.TableColName.ModifyDTime) '入帳日期
         dt.Rows.Add(dr)
         Return dt
     End Function

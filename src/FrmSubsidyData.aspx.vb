@@ -715,12 +715,12 @@ Partial Class FrmSubsidyData
                         Next
                         objUpdateDT.AcceptChanges()
                         For Each aDR As DataRow In objActRelDT.Rows
-                            aDR(DB.BeltaLor.DAT.DataModule.RelActEntrustDtl.TableColName.ActKeys) = strActKeys
-                            aDR(DB.BeltaLor.DAT.DataModule.RelActEntrustDtl.TableColName.PrjCaseKeys) = strPrjCaseKeys
+                            aDR(DB.BeltaLor.DAT.DataModule.RelActSubSidyDtl.TableColName.ActKeys) = strActKeys
+                            aDR(DB.BeltaLor.DAT.DataModule.RelActSubSidyDtl.TableColName.PrjCaseKeys) = strPrjCaseKeys
                         Next
                         For Each aDR As DataRow In objMemoDT.Rows
-                            aDR(DB.BeltaLor.DAT.DataModule.RelEntrustMemo.TableColName.ActKeys) = strActKeys
-                            aDR(DB.BeltaLor.DAT.DataModule.RelEntrustMemo.TableColName.PrjCaseKeys) = strPrjCaseKeys
+                            aDR(DB.BeltaLor.DAT.DataModule.RelSubSidyMemo.TableColName.ActKeys) = strActKeys
+                            aDR(DB.BeltaLor.DAT.DataModule.RelSubSidyMemo.TableColName.PrjCaseKeys) = strPrjCaseKeys
                         Next
                         '有設定輸出過資料
                         DB.BeltaLor.DAT.DAL.ficSubsidyData.AutoUpdateDataToDBSrv(objUpdateDT, MyAutoUpdateDBData.EnumClass.SqlDMLType.Update, objSqlCm, objSqlCn, objSqlTrans)
@@ -739,15 +739,15 @@ Partial Class FrmSubsidyData
                         strPrjCaseKeys = intDefPrjYear & ":" & intPrjCaseNo
                         '調整要新增的資料
                         For Each aDR As DataRow In objUpdateDT.Rows
-                            aDR(DB.BeltaLor.DAT.DataModule.ficEntrustData.TableColName.prjCaseNo) = intPrjCaseNo
+                            aDR(DB.BeltaLor.DAT.DataModule.ficSubsidyData.TableColName.prjCaseNo) = intPrjCaseNo
                         Next
                         For Each aDR As DataRow In objActRelDT.Rows
-                            aDR(DB.BeltaLor.DAT.DataModule.RelActEntrustDtl.TableColName.ActKeys) = strActKeys
-                            aDR(DB.BeltaLor.DAT.DataModule.RelActEntrustDtl.TableColName.PrjCaseKeys) = strPrjCaseKeys
+                            aDR(DB.BeltaLor.DAT.DataModule.RelActSubSidyDtl.TableColName.ActKeys) = strActKeys
+                            aDR(DB.BeltaLor.DAT.DataModule.RelActSubSidyDtl.TableColName.PrjCaseKeys) = strPrjCaseKeys
                         Next
                         For Each aDR As DataRow In objMemoDT.Rows
-                            aDR(DB.BeltaLor.DAT.DataModule.RelEntrustMemo.TableColName.ActKeys) = strActKeys
-                            aDR(DB.BeltaLor.DAT.DataModule.RelEntrustMemo.TableColName.PrjCaseKeys) = strPrjCaseKeys
+                            aDR(DB.BeltaLor.DAT.DataModule.RelSubSidyMemo.TableColName.ActKeys) = strActKeys
+                            aDR(DB.BeltaLor.DAT.DataModule.RelSubSidyMemo.TableColName.PrjCaseKeys) = strPrjCaseKeys
                         Next
                         '儲存資料
                         DB.BeltaLor.DAT.DAL.ficSubsidyData.AutoUpdateDataToDBSrv(objUpdateDT, MyAutoUpdateDBData.EnumClass.SqlDMLType.Delete, objSqlCm, objSqlCn, objSqlTrans)

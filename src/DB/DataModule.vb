@@ -32,7 +32,6 @@ Namespace Global.DB.BeltaLor.DAT.DataModule
             Public Const PassFlag As String = "PassFlag"
             Public Const PassDate As String = "PassDate"
             Public Const PassUser As String = "PassUser"
-            Public Const attachFilesCode As String = "attachFilesCode"
         End Class
     End Class
 
@@ -65,6 +64,15 @@ Namespace Global.DB.BeltaLor.DAT.DataModule
         Public Class TableColName
             Public Const ActKeys As String = "ActKeys"
             Public Const PrjCaseKeys As String = "PrjCaseKeys"
+            Public Const CreateUser As String = "CreateUser"
+            Public Const CreateDTime As String = "CreateDTime"
+            Public Const ModifyUser As String = "ModifyUser"
+            Public Const ModifyDTime As String = "ModifyDTime"
+            Public Const PassFlag As String = "PassFlag"
+            Public Const PassDate As String = "PassDate"
+            Public Const PassUser As String = "PassUser"
+            Public Const PassDTime As String = "PassDTime"
+            Public Const attachFilesCode As String = "attachFilesCode"
         End Class
     End Class
 
