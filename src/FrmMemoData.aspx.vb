@@ -126,7 +126,7 @@ Public Class FrmMemoData
     End Sub
 
     Private Sub GetCurrentData(Optional ByVal parRptYear As Integer = Nothing, Optional ByVal parRptCode As String = Nothing, Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing, Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing)
-        Dim Tmp_DT As New DataTable
+        Dim Tmp_DT As DataTable
 
         Tmp_DT = LoadGrid1Data(parRptYear, parRptCode, parSelectTxt, parWhereTxt, parOrderTxt, parSqlCm, parSqlCn, parSqlTrans)
 
@@ -142,7 +142,7 @@ Public Class FrmMemoData
         '該Sub採全部資料集取得後逐一檢查尋找，因此效率遠不如單筆資料取得，應該再另行改善。
 
 
-        Dim Tmp_DT As New DataTable
+        Dim Tmp_DT As DataTable
         Dim x As Integer
 
         Tmp_DT = LoadGrid1Data(0, 0, parSelectTxt, parWhereTxt, parOrderTxt, parSqlCm, parSqlCn, parSqlTrans)
@@ -401,7 +401,7 @@ Public Class FrmMemoData
         Dim iIndex As Integer
         Dim parOrderTxt As String
         Dim strSymbol As String
-        If TBOrderTxt.Value = " Then  " Then
+        If TBOrderTxt.Value = "" Then
             parOrderTxt = e.SortExpression & " ASC"
             strSymbol = "▲"
         ElseIf TBOrderTxt.Value.IndexOf(e.SortExpression) >= 0 Then
@@ -444,9 +444,9 @@ Public Class FrmMemoData
         With DataGrid1
             For I = 0 To .Items.Count - 1
                 If ViewState("strWorkStatus") = "add" OrElse ViewState("strWorkStatus") = "edit" OrElse ViewState("strWorkStatus") = "search" Then
-                    CType(CType(CType(.Items(I), System.Web.UI.WebControls.DataGridItem).Cells(0), System.Web.UI.WebControls.TableCell).Controls(0), System.Web.UI.WebControls.LinkButton).Enabled = True
+                    CType(.Items(I).Cells(0).Controls(0), LinkButton).Enabled = True
                 Else
-                    CType(CType(CType(.Items(I), System.Web.UI.WebControls.DataGridItem).Cells(0), System.Web.UI.WebControls.TableCell).Controls(0), System.Web.UI.WebControls.LinkButton).Enabled = False
+                    CType(.Items(I).Cells(0).Controls(0), LinkButton).Enabled = False
                 End If
             Next
         End With
@@ -475,7 +475,6 @@ Public Class FrmMemoData
 
     Private Function CheckAllInputData()
         Dim StrBadInput As String
-        Dim badInputFlag As Boolean = False
 
         '由於日期欄位已使用 My_DatePick 元件進行日期欄位的格式化，不再需要於此檢查。
 
