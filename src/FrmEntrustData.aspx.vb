@@ -195,7 +195,6 @@ Partial Public Class FrmEntrustData
         Dim dr As DataRow
         Dim strMemoKeys As String = GetCtrlVal("TBMemoKeys")
         Dim aryMemoKeys() As String = strMemoKeys.Split(",")
-        Dim strKeys As String = ""
         For intCou As Int32 = 0 To UBound(aryMemoKeys) Step 1
             If aryMemoKeys(intCou) <> "" Then
                 dr = dt.NewRow()
@@ -700,7 +699,6 @@ Partial Public Class FrmEntrustData
                 Dim objFileUploadManagerX1 As Sys.FileUploadManager.ServerControl.FileUploadManagerX = FindControl("FileUploadManagerX1")
                 If objFileUploadManagerX1 IsNot Nothing Then
                     strFileUploadManagerX_attachFilesCode = objFileUploadManagerX1.Key
-                    Dim objFileUploadManagerData As New Sys.FileUploadManager.FileUploadManagerData
                     Dim attachDT As DataTable = Sys.FileUploadManager.DataAccessLayer.TableModel.SysTable.fileDetailTemp.GetDataTable(strFileUploadManagerX_attachFilesCode)
                     If attachDT.Rows.Count = 0 Then attachDT = Sys.FileUploadManager.DataAccessLayer.TableModel.SysTable.fileDetail.GetDataTable(strFileUploadManagerX_attachFilesCode)
                     If parDT.Rows(intIdx)("check_y") & "" <> "" AndAlso attachDT.Rows.Count = 0 Then

@@ -23,15 +23,7 @@ Public Class FrmEntrustDataPicker
 
         ' A missing Default_Year session item converts to 0, so the query below then runs for year
         ' 0; a non-numeric value throws on conversion instead.
-        Dim intPrjYear As Integer = intDefPrjYear
-        Dim intFncItm As Integer = 0
-        Dim strKeyA As String = Nothing
-        Dim strKeyB As String = Nothing
-        Dim strKeyC As String = Nothing
-        Dim strFilter As String = Nothing
-        Dim strSort As String = Nothing
-
-        Dim dtSub As DataTable = DB.BeltaLor.DAT.DAL.ficSubsidyData.GetSelectDT(intPrjYear, intFncItm, strKeyA, strKeyB, strKeyC)
+        Dim dtSub As DataTable = DB.BeltaLor.DAT.DAL.ficSubsidyData.GetSelectDT(intDefPrjYear, 0)
         GridView1.DataSource = dtSub : GridView1.DataBind()
 
     End Sub

@@ -7,7 +7,6 @@ Imports System.Web.UI.WebControls
 
 Imports InformationSecurityDefense
 
-Imports DB.CDCFun5.DAT
 Imports ToolsFun
 
 Imports MyDBTools
@@ -193,8 +192,6 @@ Partial Public Class FrmMemoPicker
             End If
         End If
 
-        Dim Chk As CheckBox
-        Dim strRowFilter As String = ""
         For Each dr As DataRow In dtSelected.Rows
             dtUnSelected.ImportRow(dr)
         Next
@@ -290,8 +287,6 @@ Partial Public Class FrmMemoPicker
             End If
         End If
 
-        Dim Chk As CheckBox
-        Dim strRowFilter As String = ""
 
         Dim dr As DataRow
         For i As Integer = dtUnSelected.Rows.Count - 1 To 0 Step -1

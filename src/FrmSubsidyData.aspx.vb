@@ -196,7 +196,6 @@ Partial Class FrmSubsidyData
 
         Dim strMemoKeyss As String = MyWebTools.ObjCtrlTool.GetCtrlVal("TBMemoKeys")
         Dim strMemoKeyarr As String() = strMemoKeyss.Split(",")
-        Dim strCreaterDateTime As String = ""
         For i As Integer = 0 To UBound(strMemoKeyarr)
             If strMemoKeyarr(i) <> "" Then
                 Dim objDR = objReturnDT.NewRow
@@ -700,7 +699,6 @@ Partial Class FrmSubsidyData
             Try
                 Dim strActKeys As String = ""
                 Dim strPrjCaseKeys As String = ""
-                Dim strBasePayNo As String = ""
 
                 For Each objDR As DataRow In parDT.Rows
                     strActKeys = objDR("acmYear") & ":" & objDR("acmNo") & ":" & objDR("acvNo") & ":" & objDR("acmNo1") & ":" & objDR("acvNo1") & ":" & objDR("acmNo2") & ":" & objDR("acvNo2") & ":" & objDR("acpPayYear") & ":" & objDR("acpPayNo") & ":" & objDR("acvSubNo") & ":" & objDR("acpPayNo1") & ":" & objDR("acvSubNo1") & ":" & objDR("acmNoPrv")
